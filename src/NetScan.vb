@@ -74,10 +74,20 @@ Public Class NetScan
     Private Sub DoPing(ByVal o As Object)
         Dim ip As System.Net.IPAddress = o
         Dim p As New Ping
-        Dim pr As PingReply = p.Send(ip)
+        Dim pr As PingReply = Nothing
+        Try
+            pr = p.Send(ip)
+        Catch ex As PingException
+            ' This address could not be pinged, so it has no reply to raise. Mono throws the
+            ' SocketException itself instead of a PingException.
+        Catch ex As Sockets.SocketException
+        Finally
+            p.Dispose()
+        End Try
         ' The slot is freed before the UI call, so a slow PingComplete handler does not hold back
         ' the scan.
         pingBlock.Release() ' Releases one ping process for use
+        If pr Is Nothing Then Return
         Try
             Me.Invoke(New PingResults(AddressOf Results), New Object() {pr})
         Catch ex As InvalidOperationException
