@@ -72,7 +72,7 @@ Public Class NetScan
     End Sub
 
     Private Sub DoPing(ByVal o As Object)
-        Dim ip As System.Net.IPAddress = o
+        Dim ip As IPAddress = o
         Dim p As New Ping
         Dim pr As PingReply = Nothing
         Try
